@@ -42,7 +42,9 @@ Public Class AdamIdentity
             Dim searcher As New DirectorySearcher(Me.m_AdamUserDirectoryEntry, "(CN=" & key & ")")
             Dim result As SearchResult = searcher.FindOne
             If Not result Is Nothing Then
-                result.GetDirectoryEntry.Properties("SS-personalizationattr")(0) = value
+                Dim entry As DirectoryEntry = result.GetDirectoryEntry
+                entry.Properties("SS-personalizationattr")(0) = value
+                entry.CommitChanges()
             Else
                 Throw New System.Exception(key & " not found")
             End If

@@ -139,7 +139,7 @@ Public Class AdamPrincipal
     ''' <param name="role">the Role Name to be checked like a Group</param>
     ''' <returns>True if you have it, false if you don't</returns>
     Public Function IsInRole(ByVal role As String) As Boolean Implements System.Security.Principal.IPrincipal.IsInRole
-        Return False
+        Return Array.IndexOf(Me.m_roles, role) >= 0
     End Function
 
 #End Region ' IMPLEMENT : System.Security.Principal.IPrincipal
