@@ -277,8 +277,9 @@ Public Class UserObject
     End Function
 End Class
 
-Public Class XDocuments2
-    Friend ReadOnly List As New List(Of XDocument)
+''' <summary>The object model's collections: Count, and Item counting from 0.</summary>
+Public Class ItemCollection(Of T)
+    Friend ReadOnly List As New List(Of T)
 
     Public ReadOnly Property Count() As Integer
         Get
@@ -286,11 +287,15 @@ Public Class XDocuments2
         End Get
     End Property
 
-    Public ReadOnly Property Item(ByVal varIndex As Object) As XDocument
+    Public ReadOnly Property Item(ByVal varIndex As Object) As T
         Get
             Return List(CInt(varIndex))
         End Get
     End Property
+End Class
+
+Public Class XDocuments2
+    Inherits ItemCollection(Of XDocument)
 End Class
 
 Public Class Window2
@@ -380,18 +385,6 @@ Public Class ErrorObject
 End Class
 
 Public Class ErrorsCollection
-    Friend ReadOnly List As New List(Of ErrorObject)
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-
-    Public ReadOnly Property Item(ByVal varIndex As Object) As ErrorObject
-        Get
-            Return List(CInt(varIndex))
-        End Get
-    End Property
+    Inherits ItemCollection(Of ErrorObject)
 End Class
 #End Region
