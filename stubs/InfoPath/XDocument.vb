@@ -13,6 +13,8 @@ Public MustInherit Class _XDocument2
     Protected m_quiet As Boolean
     Protected m_view As ViewObject
     Protected m_solution As SolutionObject
+    Protected ReadOnly m_adapters As New DataAdapters
+    Protected ReadOnly m_dataObjects As New DataObjects
     Private ReadOnly m_ui As New UI2
 
     Public ReadOnly Property DOM() As IXMLDOMDocument2
@@ -36,6 +38,18 @@ Public MustInherit Class _XDocument2
     Public ReadOnly Property Solution() As SolutionObject
         Get
             Return m_solution
+        End Get
+    End Property
+
+    Public ReadOnly Property DataAdapters() As DataAdapters
+        Get
+            Return m_adapters
+        End Get
+    End Property
+
+    Public ReadOnly Property DataObjects() As DataObjects
+        Get
+            Return m_dataObjects
         End Get
     End Property
 
@@ -96,6 +110,17 @@ Public Class XDocument
                 m_handlers.Add(New KeyValuePair(Of InfoPathEventHandlerAttribute, MethodInfo)(handler, method))
             Next
         Next
+        If m_template.HasAttribute("service") Then
+            Dim service As Object = Assembly.LoadFrom(Path.Combine(folder, m_template.GetAttribute("service"))).CreateInstance(m_template.GetAttribute("serviceClass"))
+            For Each definition As XmlElement In m_template.SelectNodes("adapter")
+                Dim adapter As New WebServiceAdapterObject(definition, service, m_xml, m_names)
+                m_adapters.List.Add(adapter)
+                If definition.GetAttribute("dataObject") = "true" Then
+                    adapter.Query()
+                    m_dataObjects.List.Add(New DataObject(adapter))
+                End If
+            Next
+        End If
         AddHandler m_xml.NodeChanged, AddressOf Changed
         AddHandler m_xml.NodeInserted, AddressOf Changed
         AddHandler m_xml.NodeRemoved, AddressOf Changed
@@ -187,9 +212,12 @@ Public Class XDocument
         Return Nothing
     End Function
 
-    ''' <summary>Prints what the view computes with the form's code (the template's expression elements).</summary>
+    ''' <summary>Prints what the view computes with the form's code (the template's expression elements), when its input changed.</summary>
     Private Sub ShowExpressions()
         For Each expression As XmlElement In m_template.SelectNodes("expression")
+            Dim inputs As String = String.Concat(m_xml.SelectNodes(expression.GetAttribute("select"), m_names).Cast(Of XmlNode).Select(Function(n) n.OuterXml))
+            If inputs = expression.GetAttribute("last") Then Continue For
+            expression.SetAttribute("last", inputs)
             Dim value As Object = m_form.GetType().GetMethod(expression.GetAttribute("function")).Invoke(m_form, New Object() {DOM.selectNodes(expression.GetAttribute("select"))})
             Console.WriteLine(expression.GetAttribute("function") & ": " & Convert.ToString(value))
         Next
