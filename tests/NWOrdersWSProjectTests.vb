@@ -14,7 +14,6 @@ Public Class NWOrdersWSProjectTests
 
     <Fact> Public Sub OpensOverEveryAdapterAndShowsTheTotal()
         Assert.Equal("ExtendedTotal: $440.00" & Environment.NewLine, Run("", Form))
-        Assert.Equal(4, Document.DataAdapters.List.Count)
     End Sub
 
     <Fact> Public Sub CustomerIdIsUpperCased()

@@ -6,6 +6,7 @@ Imports Xunit
 
 ' Part 002's forms against the ADAM stand-in and a copy of the shipped store.
 Public Class WindowsApplication2Tests
+    Implements IDisposable
     Private Const AliceSid As String = "S-1-5-21-3623811015-3361044348-30300820-1101"
     Private ReadOnly m_store As String = Path.GetTempFileName()
     Private ReadOnly m_form As New AddUser
@@ -16,6 +17,11 @@ Public Class WindowsApplication2Tests
         Field(Of TextBox)(m_form, "txtadminpwd").Text = "admin"
         Field(Of TextBox)(m_form, "txtauthzstore").Text = "msxml://" & m_store
         Assert.Empty(Messages(AddressOf Field(Of Button)(m_form, "Button2").PerformClick))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_form.Close()
+        File.Delete(m_store)
     End Sub
 
     Private Function Roles() As String()
