@@ -121,11 +121,10 @@ Public Class DataAdapters
     Implements IEnumerable
     Friend ReadOnly List As New List(Of WebServiceAdapterObject)
 
-    ''' <summary>By name or by position; Nothing for a name the form lacks.</summary>
+    ''' <summary>By name; Nothing for a name the form lacks.</summary>
     Default Public ReadOnly Property Item(ByVal varIndex As Object) As Object
         Get
-            If TypeOf varIndex Is String Then Return List.Find(Function(a) a.Name = CStr(varIndex))
-            Return List(CInt(varIndex))
+            Return List.Find(Function(a) a.Name = CStr(varIndex))
         End Get
     End Property
 
