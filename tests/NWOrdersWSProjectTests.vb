@@ -68,9 +68,13 @@ Public Class NWOrdersWSProjectTests
         Assert.Equal(25, Document.DOM.selectNodes(Detail).length)
     End Sub
 
-    <Fact> Public Sub DetailOrderIdChangeKeepsItsOwnRules()
-        Assert.DoesNotContain("Alert", Run("", Form, "set " & Detail & "[1]/s0:OrderID 10248", "set " & Detail & "[1]/s0:OrderID"))
-        Assert.Equal("", Value(Detail & "[1]/s0:OrderID"))
+    <Fact> Public Sub BlankedDetailOrderIdTakesTheRememberedOrderId()
+        Run("", Form, "set " & Detail & "[3]/s0:OrderID")
+        Assert.Equal("", Value(Detail & "[3]/s0:OrderID"))
+        Dim printed As String = Run("", "set " & Detail & "[1]/s0:OrderID 10248", "set " & Detail & "[2]/s0:OrderID", "insert " & Detail, "set " & Detail & "[4]/s0:OrderID")
+        Assert.DoesNotContain("Alert", printed)
+        Assert.Equal("10248", Value(Detail & "[2]/s0:OrderID"))
+        Assert.Equal("10248", Value(Detail & "[4]/s0:OrderID"))
     End Sub
 
     <Fact> Public Sub UpdateAndInsertGoThroughTheServiceOrAlertItsFault()

@@ -551,7 +551,7 @@ Public Class NWOrdersWSProject
 
             ' A detail row with a blank OrderID is given the remembered order ID.
             If strOrderID = "" And strThisOrderID <> "" Then
-                nodelistParent = e.Source.selectSingleNode("s0:OrderID")
+                nodelistParent = e.Source.parentNode.parentNode.selectSingleNode("s0:OrderID")
                 If Not nodelistParent Is Nothing Then
                     nodelistParent.text = strThisOrderID
                 End If
