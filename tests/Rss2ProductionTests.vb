@@ -35,6 +35,21 @@ Public Class Rss2ProductionTests
         Assert.Contains("Changed", File.ReadAllText(Folder & "\rss.xml"))
     End Sub
 
+    <Fact> Public Sub SaveKeepsEmptyElementsAndEscapesAttributesAndDropsAnEmptyXhtmlBody()
+        Run("", Form)
+        Dim item As Xml.XmlNode = Document.DOM.selectSingleNode("//item").Node
+        item.ReplaceChild(item.OwnerDocument.CreateElement("body", "http://www.w3.org/1999/xhtml"), item.SelectSingleNode("body"))
+        item.AppendChild(item.OwnerDocument.CreateElement("author"))
+        Dim category As Xml.XmlElement = item.OwnerDocument.CreateElement("category")
+        category.SetAttribute("domain", "http://a.example/?a=1&b=2")
+        item.AppendChild(category).InnerText = "News"
+        Assert.DoesNotContain("Alert", Run("", "click btnSaveRSS"))
+        Dim saved As String = File.ReadAllText(Folder & "\rss.xml")
+        Assert.Contains("<author></author>", saved)
+        Assert.Contains("<category domain=""http://a.example/?a=1&amp;b=2"">News</category>", saved)
+        Assert.DoesNotContain("<body", saved)
+    End Sub
+
     <Fact> Public Sub SaveRefusesInvalidRssOrMissingSchema()
         Assert.Contains("Alert: Validation error(s): ", Run("", Form, "set /rss/channel/ttl soon", "click btnSaveRSS"))
         Assert.False(File.Exists(Folder & "\rss.xml"))
@@ -61,6 +76,11 @@ Public Class Rss2ProductionTests
         Assert.Equal("mine", Document.DOM.selectSingleNode("//guid").text)
         Run("", "set /rss/channel/item/guid http://www.miralix.ws/", "set /rss/channel/item/link http://c.example/")
         Assert.Equal("http://c.example/", Document.DOM.selectSingleNode("//guid").text)
+        Run("", "insert /rss/channel/item", "set /rss/channel/item[2]/title Next", "set /rss/channel/item[2]/description Other",
+            "set /rss/channel/item[2]/guid http://www.miralix.ws/", "set /rss/channel/item[2]/link http://d.example/")
+        Assert.EndsWith(" GMT", Document.DOM.selectSingleNode("//item[2]/pubDate").text)
+        Assert.Equal({"First", "Other"}, {Document.DOM.selectSingleNode("//item[1]/body").text, Document.DOM.selectSingleNode("//item[2]/body").text})
+        Assert.Equal({"http://c.example/", "http://d.example/"}, {Document.DOM.selectSingleNode("//item[1]/guid").text, Document.DOM.selectSingleNode("//item[2]/guid").text})
     End Sub
 
     <Fact> Public Sub ViewButtonsSetCaptionAndWindow()

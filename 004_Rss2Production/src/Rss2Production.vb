@@ -260,11 +260,12 @@ Public Class Rss2Production
             strDoc = Mid$(strDoc, InStr(strDoc, "<rss"))
             strDoc = strGoodDeclaration + strDoc
             strDoc = Replace(strDoc, strBadLang, "")
+            ' The XHTML namespace declaration is removed from every element and then put back
+            ' only on body start tags. It goes first, so an empty body that carried it is
+            ' <body/> too when empty body elements are removed.
+            strDoc = Replace(strDoc, strBadNamespace2, "")
             ' Empty body elements are removed before parsing, so they appear in neither file.
             strDoc = Replace(strDoc, "<body/>", "")
-            ' The XHTML namespace declaration is removed from every element and then put back
-            ' only on body start tags.
-            strDoc = Replace(strDoc, strBadNamespace2, "")
             strDoc = Replace(strDoc, "<body>", "<body " + strBadNamespace2 + ">")
 
             ' The no-body file (j = 0) is built, validated and written first. If validation
@@ -297,6 +298,8 @@ Public Class Rss2Production
                         ' comments, CDATA and whitespace nodes never reach the output.
                         Select Case .NodeType
                             Case XmlNodeType.Element
+                                ' An empty element, such as <author/>, has no EndElement node.
+                                Dim blnEmpty As Boolean = .IsEmptyElement
                                 If Not blnNoNode Then
                                     strYesNo.Append(Space(.Depth * 2))
                                 End If
@@ -306,11 +309,16 @@ Public Class Rss2Production
                                     strOldNodeName = .Name
                                     ' Only the first attribute of each element is copied. The
                                     ' reader stays on that attribute, so .Name and .Value here
-                                    ' refer to the attribute, not the element.
+                                    ' refer to the attribute, not the element. Its value is
+                                    ' escaped, so "&" and quotes in a URL stay well-formed.
                                     If (.MoveToFirstAttribute) Then
-                                        strYesNo.Append(" " + .Name + "=""" + .Value + """>")
+                                        strYesNo.Append(" " + .Name + "=""" + System.Security.SecurityElement.Escape(.Value) + """>")
                                     Else
                                         strYesNo.Append(">")
+                                    End If
+                                    If blnEmpty Then
+                                        strYesNo.Append("</" + strOldNodeName + ">")
+                                        If Not blnNoNode Then strYesNo.Append(vbCrLf)
                                     End If
                                 End If
                                 ' The length test keeps empty or very short names from
@@ -470,7 +478,7 @@ Public Class Rss2Production
         End If
         Try
             'Set the value for pubDate if it is blank
-            Dim oNode As IXMLDOMNode = e.Source.parentNode.selectSingleNode("//pubDate")
+            Dim oNode As IXMLDOMNode = e.Source.parentNode.selectSingleNode("../pubDate")
             If oNode.text = "" Then
                 Dim oUtc As Date = System.DateTime.UtcNow
                 oNode.text = oUtc.ToString("R")
@@ -490,7 +498,7 @@ Public Class Rss2Production
         ' If the description is not blank, check the underlying XHTML Block content region and, if 
         ' it is blank, copy the value of the Description text input control
         If Not strDescript = "" Then
-            Dim oNode As IXMLDOMNode = e.Source.parentNode.selectSingleNode("//body")
+            Dim oNode As IXMLDOMNode = e.Source.parentNode.selectSingleNode("../body")
             ' The description is copied only into an empty body, so text the user has already
             ' typed in the body is never overwritten.
             If oNode.text = "" Then
@@ -509,7 +517,7 @@ Public Class Rss2Production
         ' guid node content region and, if it contains the default link, copy the value of the link text input
         ' control to the guid
         If Not strLink = "http://www.miralix.ws/" And Not strLink = "" Then
-            Dim oNode As IXMLDOMNode = e.Source.parentNode.selectSingleNode("//guid")
+            Dim oNode As IXMLDOMNode = e.Source.parentNode.selectSingleNode("../guid")
             ' The guid follows the link only while it still holds the default address. Once
             ' the guid is changed, later link edits leave it alone.
             If oNode.text = "http://www.miralix.ws/" Then
