@@ -47,6 +47,8 @@ Public Class NWOrdersWSProjectTests
         Assert.Equal("42", Value(Detail & "[2]/s0:ProductID"))
         Assert.DoesNotContain("Alert", Run("", "set " & Detail & "[2]/s0:ProductID 2", "set " & Detail & "[3]/s0:ProductID 99"))
         Assert.Equal("99", Value(Detail & "[3]/s0:ProductID"))
+        Assert.DoesNotContain("Alert", Run("", "delete " & Detail & "[1]", "set " & Detail & "[1]/s0:ProductID 11"))
+        Assert.Equal("11", Value(Detail & "[1]/s0:ProductID"))
     End Sub
 
     <Fact> Public Sub OrderIdChangeEmptiesTheProductList()

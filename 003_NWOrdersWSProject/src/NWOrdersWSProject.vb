@@ -256,6 +256,8 @@ Public Class NWOrdersWSProject
 
         Try
 
+            strProdIDs = ""
+
             ' Iterate through the child node of each of the OrderDetail nodes 
             ' and write the extended total of the line items
             For Each O In CType(objDetails, System.Collections.IEnumerable)
@@ -300,8 +302,8 @@ Public Class NWOrdersWSProject
                 If Not P Is Nothing Then
                     If IsNumeric(P.text) Then
                         ' Each numeric ProductID is added with a trailing space, which is the
-                        ' format the duplicate check in ProductID_OnBeforeChange searches. Entries
-                        ' are only cleared when the order's OrderID changes.
+                        ' format the duplicate check in ProductID_OnBeforeChange searches. The list
+                        ' is built afresh on each run, so it holds the products on the order now.
                         strProdIDs = strProdIDs & P.text & " "
                     End If
                 End If
@@ -392,9 +394,11 @@ Public Class NWOrdersWSProject
 
         If e.IsUndoRedo Or e.Operation = "Delete" Then
         Else
-            ' A new order ID empties the product list, so products from the previously loaded
-            ' order do not count as duplicates.
+            ' A new order ID empties the product list and the remembered order ID, so products
+            ' from the previously loaded order do not count as duplicates and its ID is not
+            ' given to the new order's rows.
             strProdIDs = ""
+            strThisOrderID = ""
         End If
     End Sub
 
@@ -610,6 +614,8 @@ Public Class NWOrdersWSProject
             If Not dataAdapter Is Nothing Then
                 If dataAdapter.SubmitAllowed Then
                     dataAdapter.Submit()
+                Else
+                    Throw New Exception("The " & dataAdapter.Name & " data connection does not allow submitting.")
                 End If
             End If
 
