@@ -85,14 +85,17 @@ Public Class AdamPrincipal
     ''' <param name="p_PWD"></param>
     ''' <returns></returns>
     Public Shared Function Login(ByVal p_Name As String, ByVal p_PWD As String) As AdamPrincipal
+        Dim adamRoot As DirectoryEntry = Nothing
+        Dim searcher As DirectorySearcher = Nothing
         Try
             ' Get the root of ADAM
             Dim adamRootString As Object = Configuration.ConfigurationSettings.AppSettings("ADAMPath")
             If adamRootString Is Nothing Then Throw New System.Exception("Can't find ADAMPath in the config file")
-            Dim adamRoot As New DirectoryEntry(adamRootString.ToString, pf_makeFullDN(p_Name), p_PWD, AuthenticationTypes.None)
+            ' The user's password goes over SSL, to the SSL port of the server that ADAMPath names.
+            adamRoot = New DirectoryEntry(adamRootString.ToString, pf_makeFullDN(p_Name), p_PWD, AuthenticationTypes.SecureSocketsLayer)
 
             ' Find the user that we're looking for
-            Dim searcher As New DirectorySearcher(adamRoot)
+            searcher = New DirectorySearcher(adamRoot)
             searcher.Filter = "(&(objectClass=user)(name=" & pf_escapeLdapFilter(p_Name) & "))"
             Dim result As SearchResult = searcher.FindOne
             If result Is Nothing Then
@@ -117,6 +120,10 @@ Public Class AdamPrincipal
             Return New AdamPrincipal(New AdamIdentity(p_Name, result.GetDirectoryEntry), context, roles)
         Catch ex As System.Exception
             Throw New System.Exception("Login Failed")
+        Finally
+            ' The identity keeps an entry of its own; the root's connection closes here.
+            If Not searcher Is Nothing Then searcher.Dispose()
+            If Not adamRoot Is Nothing Then adamRoot.Dispose()
         End Try
     End Function
 

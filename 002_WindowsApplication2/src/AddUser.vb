@@ -83,7 +83,8 @@ Public Class AddUser
 
         Dim results As SearchResult
         Me.ListBox1.Items.Clear()
-        For Each results In searcher.FindAll
+        Dim found As SearchResultCollection = searcher.FindAll
+        For Each results In found
             Dim rawSID As Byte() = results.Properties("objectSID").Item(0)
             Dim ptr As IntPtr = AllocHGlobal(rawSID.Length)
             Copy(rawSID, 0, ptr, rawSID.Length)
@@ -98,6 +99,10 @@ Public Class AddUser
 
             Me.m_SIDNAMEHashtable.Add(sid, results.Properties("name").Item(0))
         Next
+        ' The results, the searcher and the entry's connection are released once the users are listed.
+        found.Dispose()
+        searcher.Dispose()
+        entry.Dispose()
 
         m_store = New AzAuthorizationStoreClass()
 

@@ -37,8 +37,10 @@ Public Class testbind
     End Function
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Dim myentry As DirectoryEntry
+        Dim mysearcher As System.DirectoryServices.DirectorySearcher
+        Dim myrslt As System.DirectoryServices.SearchResultCollection
         Try
-            Dim myentry As DirectoryEntry
             If CheckBox1.Checked = True Then
                 myentry = New DirectoryEntry("LDAP://" & txtsrvname.Text & ":" & txtport.Text & "/" & txtapplicationDN.Text, _
                                                           txtadminuser.Text, txtadminpwd.Text, CType(pf_prepareflag(), System.DirectoryServices.AuthenticationTypes))
@@ -48,17 +50,22 @@ Public Class testbind
                 myentry = New DirectoryEntry("LDAP://" & txtsrvname.Text & ":" & txtport.Text & "/" & txtapplicationDN.Text, _
                                                           Nothing, Nothing, CType(pf_prepareflag(), System.DirectoryServices.AuthenticationTypes))
             End If
-            Dim mysearcher As System.DirectoryServices.DirectorySearcher = New System.DirectoryServices.DirectorySearcher(myentry)
+            mysearcher = New System.DirectoryServices.DirectorySearcher(myentry)
             mysearcher.Filter = "(objectClass=user)"
             ' Creating the entry does not connect. The bind happens here, so connection and login
             ' errors surface at this call and reach the Catch.
-            Dim myrslt As System.DirectoryServices.SearchResultCollection = mysearcher.FindAll()
+            myrslt = mysearcher.FindAll()
             Dim x As Integer = myrslt.Count
             MessageBox.Show(x.ToString())
             MessageBox.Show(myentry.AuthenticationType.ToString())
         Catch ex As Exception
             MessageBox.Show(ex.Message)
 
+        Finally
+            ' Released whether the search worked or threw, so no connection stays open per click.
+            If Not myrslt Is Nothing Then myrslt.Dispose()
+            If Not mysearcher Is Nothing Then mysearcher.Dispose()
+            If Not myentry Is Nothing Then myentry.Dispose()
         End Try
     End Sub
 

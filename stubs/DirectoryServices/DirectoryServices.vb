@@ -17,6 +17,7 @@ Namespace System.DirectoryServices
     End Enum
 
     Public Class DirectoryEntry
+        Implements IDisposable
         Private ReadOnly m_server As String
         Private ReadOnly m_dn As String
         Private ReadOnly m_user As String
@@ -70,6 +71,25 @@ Namespace System.DirectoryServices
             m_properties.Changed.Clear()
         End Sub
 
+        ''' <summary>Closes the entry's connection, if it has opened one.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If m_connection Is Nothing Then Return
+            Close(m_connection)
+            m_connection = Nothing
+        End Sub
+
+        ''' <summary>
+        ''' Ends the session with an unbind, after which the server closes the connection and the
+        ''' library's reader stops. (The library's Disconnect crashes the process over SSL in Mono's build.)
+        ''' </summary>
+        Private Shared Sub Close(ByVal conn As LdapConnection)
+            conn.SendRequest(New LdapUnbindRequest(Nothing), Nothing)
+            For i As Integer = 1 To 100
+                If Not conn.Connected Then Return
+                Threading.Thread.Sleep(10)
+            Next
+        End Sub
+
         Friend Function Entry(ByVal dn As String) As DirectoryEntry
             Return New DirectoryEntry("LDAP://" & m_server & "/" & dn, m_user, m_password, m_authenticationType)
         End Function
@@ -87,17 +107,27 @@ Namespace System.DirectoryServices
             If m_connection Is Nothing Then
                 Dim colon As Integer = m_server.LastIndexOf(":")
                 Dim conn As New LdapConnection()
-                ' Its finalizer throws in Mono's build of the library; the socket closes with the process.
+                ' Neither its finalizer nor its connection's may run: in Mono's build of the library the
+                ' first throws and the second blocks the process's exit over SSL. The socket closes at
+                ' Dispose or with the process.
                 GC.SuppressFinalize(conn)
                 conn.SecureSocketLayer = (m_authenticationType And AuthenticationTypes.SecureSocketsLayer) <> 0
                 If colon < 0 Then
-                    conn.Connect(m_server, 389)
+                    ' With no port named, SSL goes to LDAP's SSL port and the rest to its plain one.
+                    conn.Connect(m_server, If(conn.SecureSocketLayer, 636, 389))
                 Else
                     conn.Connect(m_server.Substring(0, colon), Integer.Parse(m_server.Substring(colon + 1)))
                 End If
-                If Not String.IsNullOrEmpty(m_user) And (m_authenticationType And AuthenticationTypes.Anonymous) = 0 Then
-                    conn.Bind(3, m_user, m_password)
-                End If
+                GC.SuppressFinalize(GetType(LdapConnection).GetField("conn", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(conn))
+                Try
+                    If Not String.IsNullOrEmpty(m_user) And (m_authenticationType And AuthenticationTypes.Anonymous) = 0 Then
+                        conn.Bind(3, m_user, m_password)
+                    End If
+                Catch
+                    ' A refused bind leaves no connection open, as in the real one.
+                    Close(conn)
+                    Throw
+                End Try
                 ' Which attributes hold octet strings comes from the server's schema.
                 m_octetStrings = New List(Of String)
                 Dim schema As IEnumerator = conn.FetchSchema(conn.GetSchemaDN()).AttributeSchemas
@@ -112,6 +142,7 @@ Namespace System.DirectoryServices
     End Class
 
     Public Class DirectorySearcher
+        Implements IDisposable
         Private ReadOnly m_searchRoot As DirectoryEntry
         Private m_filter As String = "(objectClass=*)"
 
@@ -142,10 +173,19 @@ Namespace System.DirectoryServices
         Public Function FindAll() As SearchResultCollection
             Return m_searchRoot.Search(m_filter)
         End Function
+
+        ''' <summary>The search root is the caller's to dispose; the searcher holds nothing else.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class SearchResultCollection
         Inherits ObjectModel.Collection(Of SearchResult)
+        Implements IDisposable
+
+        ''' <summary>The results are read in full by the search; nothing stays open.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class SearchResult
