@@ -9,6 +9,8 @@ ldapsearch -x -H ldap://127.0.0.1:2389 -b "" -s base >/dev/null 2>&1 && exit 0
 rm -rf "$run" && mkdir -p "$run/myappxx" "$run/myapp"
 openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=127.0.0.1" -addext "subjectAltName=IP:127.0.0.1" \
   -keyout "$run/key.pem" -out "$run/cert.pem" 2>/dev/null
+# cert-sync would drop the new certificate where one of an earlier start holds its file name.
+rm -f "${XDG_CONFIG_HOME:-$HOME/.config}/.mono/new-certs/Trust/$(openssl x509 -hash -noout -in "$run/cert.pem").0"
 cert-sync --quiet --user "$run/cert.pem"
 sed "s#@RUN@#$run#g; s#@HERE@#$here#g" "$here/slapd.conf" > "$run/slapd.conf"
 slapadd -q -f "$run/slapd.conf" -b "DC=MyAppXX,DC=BELNORIO,DC=COM" -l "$here/myappxx.ldif"
