@@ -89,8 +89,6 @@ Public Class NWOrdersWSProject
     Public Sub CustomerID_OnAfterChange( _
             ByVal e As DataDOMEvent)
 
-        Dim node As IXMLDOMNode
-
         ' Undo/redo and deletes are skipped, so undo can restore the original casing.
         If e.IsUndoRedo Or e.Operation = "Delete" Then
         Else
@@ -114,7 +112,6 @@ Public Class NWOrdersWSProject
         If e.IsUndoRedo Then
         Else
 
-            Dim strDate As String
             Try
 
                 ' If the date is blank (and the blank date is stored as 0001-01-01T00:00:00.00?)
@@ -147,7 +144,6 @@ Public Class NWOrdersWSProject
         If e.IsUndoRedo Then
         Else
 
-            Dim strDate As String
             Try
 
                 ' If the date is blank (and the blank date is stored as 0001-01-01T00:00:00.00?)
@@ -239,7 +235,6 @@ Public Class NWOrdersWSProject
         Dim dblPrice As Double
         Dim dblDiscount As Double
         Dim dblTotal As Double
-        Dim strTotal As String
         Dim strXml As String
         Dim i As Integer
         Dim intNodeCount As Integer = objDetails.length
@@ -250,7 +245,6 @@ Public Class NWOrdersWSProject
         Dim D As IXMLDOMNode
         Dim P As IXMLDOMNode
         Dim strThisLineItem As String
-        Dim strThisNode As String
 
         Dim strShowMessage As String
 
@@ -417,8 +411,6 @@ Public Class NWOrdersWSProject
 
             Dim objXML As System.Xml.XmlDocument
 
-            Dim domProducts As IXMLDOMDocument
-
             Dim i As Integer
             Dim intNodeCount As Integer
             Dim objElemCollectionProdID As System.Xml.XmlNodeList
@@ -505,7 +497,6 @@ Public Class NWOrdersWSProject
     <InfoPathEventHandler(MatchPath:="/dfs:myFields/dfs:dataFields/s0:GetOrderSPResponse/s0:GetOrderSPResult/s0:OrderDetails/s0:OrderDetail", EventType:=InfoPathEventType.OnBeforeChange)> _
     Public Sub OrderDetail_OnBeforeChange(ByVal e As DataDOMEvent)
 
-        Dim intNodeCount As Integer
         Dim strNodeName As String
         Dim nodelistParent As IXMLDOMNodeList
 
@@ -540,9 +531,6 @@ Public Class NWOrdersWSProject
 
         Dim strOrderID As String
         Dim nodelistParent As IXMLDOMNode
-        Dim strNodeValue As String
-        Dim nodeOrderDate As Date
-        Dim nodeRequiredDate As Date
 
         If e.IsUndoRedo Or e.Operation = "Delete" Then
         Else
