@@ -69,7 +69,7 @@ Public Class NWOrdersWSProject
         Dim Timeout As Integer
 
 
-        For Each dataAdapter In CType(adapters, System.Collections.IEnumerable)
+        For Each dataAdapter In adapters
 
             Name = CType(dataAdapter, WebServiceAdapter2).Name
             bstrInput = CType(dataAdapter, WebServiceAdapter2).Input
@@ -116,7 +116,7 @@ Public Class NWOrdersWSProject
 
                 ' If the date is blank (and the blank date is stored as 0001-01-01T00:00:00.00?)
                 ' For any null date, default to 2001-01-01T00:00:00
-                nodeRequiredDate = CType(e.Source.selectSingleNode("//s0:RequiredDate"), IXMLDOMNode)
+                nodeRequiredDate = e.Source.selectSingleNode("//s0:RequiredDate")
 
                 If Not nodeRequiredDate Is Nothing Then
                     ' Only the first 10 characters are compared, so any time or fraction after
@@ -130,7 +130,7 @@ Public Class NWOrdersWSProject
                 End If
 
             Catch ex As Exception
-                CType(thisXDocument.UI, UI2).Alert(ex.Message & vbCrLf & ex.StackTrace)
+                thisXDocument.UI.Alert(ex.Message & vbCrLf & ex.StackTrace)
             End Try
         End If
 
@@ -148,7 +148,7 @@ Public Class NWOrdersWSProject
 
                 ' If the date is blank (and the blank date is stored as 0001-01-01T00:00:00.00?)
                 ' For any null date, default to 2001-01-01T00:00:00
-                nodeShippedDate = CType(e.Source.selectSingleNode("//s0:ShippedDate"), IXMLDOMNode)
+                nodeShippedDate = e.Source.selectSingleNode("//s0:ShippedDate")
 
                 If Not nodeShippedDate Is Nothing Then
                     ' Only the first 10 characters are compared, and the value is replaced with
@@ -161,7 +161,7 @@ Public Class NWOrdersWSProject
                 End If
 
             Catch ex As Exception
-                CType(thisXDocument.UI, UI2).Alert(ex.Message & vbCrLf & ex.StackTrace)
+                thisXDocument.UI.Alert(ex.Message & vbCrLf & ex.StackTrace)
             End Try
         End If
 
@@ -180,7 +180,7 @@ Public Class NWOrdersWSProject
             Try
                 ' If the value of <OrderDate> = 2001-01-01T00:00:00 (i.e., the new, blank order date)
                 ' set the order date to the current date/time
-                nodeOrderDate = CType(CType(e.XDocument, _XDocument2).DOM, IXMLDOMDocument2).selectSingleNode("//s0:OrderDate")
+                nodeOrderDate = e.XDocument.DOM.selectSingleNode("//s0:OrderDate")
 
                 If Not nodeOrderDate Is Nothing Then
                     ' This is an exact string match, so a marker with a fraction or a time zone
@@ -194,7 +194,7 @@ Public Class NWOrdersWSProject
 
                 ' If the date is blank (and the blank date is stored as 0001-01-01T00:00:00.00?)
                 ' For any null date, default to 2001-01-01T00:00:00
-                nodeRequiredDate = CType(CType(e.XDocument, _XDocument2).DOM, IXMLDOMDocument2).selectSingleNode("//s0:RequiredDate")
+                nodeRequiredDate = e.XDocument.DOM.selectSingleNode("//s0:RequiredDate")
                 ' If no RequiredDate node exists, the exception goes to the catch block and an
                 ' alert is shown.
                 If Left(nodeRequiredDate.text, 10) = "0001-01-01" Then
@@ -215,7 +215,7 @@ Public Class NWOrdersWSProject
                 End If
 
             Catch ex As Exception
-                CType(thisXDocument.UI, UI2).Alert(ex.Message & vbCrLf & ex.StackTrace)
+                thisXDocument.UI.Alert(ex.Message & vbCrLf & ex.StackTrace)
             End Try
 
 
@@ -254,7 +254,7 @@ Public Class NWOrdersWSProject
 
             ' Iterate through the child node of each of the OrderDetail nodes 
             ' and write the extended total of the line items
-            For Each O In CType(objDetails, System.Collections.IEnumerable)
+            For Each O In objDetails
                 With O
                     strThisLineItem = O.xml
                     strThisLineItem = Replace(strThisLineItem, vbTab, "")
@@ -322,7 +322,7 @@ Public Class NWOrdersWSProject
                     strShowMessage = strShowMessage & "Do you want to continue displaying this message?"
 
                     ' Answering No turns off the summary for the life of this object.
-                    If CType(thisXDocument.UI, UI2).Confirm(strShowMessage, XdConfirmButtons.xdYesNo) = XdConfirmChoice.xdNo Then
+                    If thisXDocument.UI.Confirm(strShowMessage, XdConfirmButtons.xdYesNo) = XdConfirmChoice.xdNo Then
                         blnShowMessage = False
                     End If
 
@@ -335,7 +335,7 @@ Public Class NWOrdersWSProject
             End If
 
         Catch ex As Exception
-            CType(thisXDocument.UI, UI2).Alert(ex.Message & vbCrLf & ex.StackTrace)
+            thisXDocument.UI.Alert(ex.Message & vbCrLf & ex.StackTrace)
         End Try
 
     End Function
@@ -375,7 +375,7 @@ Public Class NWOrdersWSProject
                         End If
 
                     Catch ex As Exception
-                        CType(thisXDocument.UI, UI2).Alert(ex.Message & vbCrLf & ex.StackTrace)
+                        thisXDocument.UI.Alert(ex.Message & vbCrLf & ex.StackTrace)
                     End Try
                 Else
                 End If
@@ -438,9 +438,9 @@ Public Class NWOrdersWSProject
                 ' Retrieve the XML from the secondary data source
 
                 ' GetProductsDetailed is the name of the secondary data source
-                objDataObject = CType(thisXDocument.DataObjects, DataObjects).Item("GetProductsDetailed")
+                objDataObject = thisXDocument.DataObjects.Item("GetProductsDetailed")
 
-                domProdData = CType(objDataObject, DataObject).DOM
+                domProdData = objDataObject.DOM
                 strObj = domProdData.xml
 
                 ' Create an XmlDocument object from the XML string
@@ -489,7 +489,7 @@ Public Class NWOrdersWSProject
                 End If
 
             Catch ex As Exception
-                CType(thisXDocument.UI, UI2).Alert(ex.Message & vbCrLf & ex.StackTrace)
+                thisXDocument.UI.Alert(ex.Message & vbCrLf & ex.StackTrace)
             End Try
         End If
     End Sub
@@ -504,7 +504,7 @@ Public Class NWOrdersWSProject
             strNodeName = e.Source.parentNode.parentNode.nodeName
 
             ' Get number of OrderDetail nodes in the repeating table
-            nodelistParent = CType(e.XDocument, _XDocument2).DOM.selectNodes("//s0:OrderDetail")
+            nodelistParent = e.XDocument.DOM.selectNodes("//s0:OrderDetail")
 
             If Not nodelistParent Is Nothing Then
                 ' All OrderDetail nodes in the document are counted. Returning False cancels the
@@ -654,13 +654,13 @@ Public Class NWOrdersWSProject
             strMsg = strMsg & Now.ToLongDateString & " at " & Now.ToLongTimeString & " by the " & dataAdapter.Name & _
                             " Web method of the NWOrdersWS Web service at " & dataAdapter.WSDLURL & "."
 
-            CType(thisXDocument.UI, UI2).Alert(strMsg)
+            thisXDocument.UI.Alert(strMsg)
 
         Catch ex As Exception
             ' For any standard error (like a crashed database connection) or
             ' custom error thrown from the webservice, show the error message
             ' if the update to the database failed.
-            CType(thisXDocument.UI, UI2).Alert(ex.Message)
+            thisXDocument.UI.Alert(ex.Message)
         End Try
 
     End Sub
