@@ -231,7 +231,7 @@ Public Class NWOrdersWSProject
     ' Writes the extended total of the line items in the Order Details
     Public Function ExtendedTotal(ByVal objDetails As IXMLDOMNodeList) As String
 
-        Dim intQty As Double
+        Dim dblQty As Double
         Dim dblPrice As Double
         Dim dblDiscount As Double
         Dim dblTotal As Double
@@ -240,10 +240,11 @@ Public Class NWOrdersWSProject
         Dim intNodeCount As Integer = objDetails.length
 
         Dim strReturnMessage As String
-        Dim O As IXMLDOMNode
-        Dim Q As IXMLDOMNode
-        Dim D As IXMLDOMNode
-        Dim P As IXMLDOMNode
+        Dim nodeDetail As IXMLDOMNode
+        Dim nodeQuantity As IXMLDOMNode
+        Dim nodeUnitPrice As IXMLDOMNode
+        Dim nodeDiscount As IXMLDOMNode
+        Dim nodeProductID As IXMLDOMNode
         Dim strThisLineItem As String
 
         Dim strShowMessage As String
@@ -254,51 +255,51 @@ Public Class NWOrdersWSProject
 
             ' Iterate through the child node of each of the OrderDetail nodes 
             ' and write the extended total of the line items
-            For Each O In objDetails
-                With O
-                    strThisLineItem = O.xml
+            For Each nodeDetail In objDetails
+                With nodeDetail
+                    strThisLineItem = nodeDetail.xml
                     strThisLineItem = Replace(strThisLineItem, vbTab, "")
                     strThisLineItem = Replace(strThisLineItem, vbCrLf, "")
                 End With
 
-                strXml &= Replace(O.xml, vbTab, "") & vbCrLf
+                strXml &= Replace(nodeDetail.xml, vbTab, "") & vbCrLf
 
-                P = O.selectSingleNode("s0:Quantity")
-                If Not P Is Nothing Then
+                nodeQuantity = nodeDetail.selectSingleNode("s0:Quantity")
+                If Not nodeQuantity Is Nothing Then
                     ' A non-numeric quantity counts as zero.
-                    If IsNumeric(P.text) Then
-                        intQty = CDbl(P.text)
+                    If IsNumeric(nodeQuantity.text) Then
+                        dblQty = CDbl(nodeQuantity.text)
                     Else
-                        intQty = 0.0
+                        dblQty = 0.0
                     End If
                 End If
 
-                Q = O.selectSingleNode("s0:UnitPrice")
-                If Not Q Is Nothing Then
-                    If IsNumeric(Q.text) Then
-                        dblPrice = CDbl(Q.text)
+                nodeUnitPrice = nodeDetail.selectSingleNode("s0:UnitPrice")
+                If Not nodeUnitPrice Is Nothing Then
+                    If IsNumeric(nodeUnitPrice.text) Then
+                        dblPrice = CDbl(nodeUnitPrice.text)
                     Else
                         dblPrice = 0.0
                     End If
                 End If
 
-                D = O.selectSingleNode("s0:Discount")
-                If Not D Is Nothing Then
-                    If IsNumeric(D.text) Then
-                        dblDiscount = CDbl(D.text)
+                nodeDiscount = nodeDetail.selectSingleNode("s0:Discount")
+                If Not nodeDiscount Is Nothing Then
+                    If IsNumeric(nodeDiscount.text) Then
+                        dblDiscount = CDbl(nodeDiscount.text)
                     Else
                         dblDiscount = 0.0
                     End If
                 End If
 
-                P = O.selectSingleNode("s0:ProductID")
+                nodeProductID = nodeDetail.selectSingleNode("s0:ProductID")
 
-                If Not P Is Nothing Then
-                    If IsNumeric(P.text) Then
+                If Not nodeProductID Is Nothing Then
+                    If IsNumeric(nodeProductID.text) Then
                         ' Each numeric ProductID is added with a trailing space, which is the
                         ' format the duplicate check in ProductID_OnBeforeChange searches. The list
                         ' is built afresh on each run, so it holds the products on the order now.
-                        strProdIDs = strProdIDs & P.text & " "
+                        strProdIDs = strProdIDs & nodeProductID.text & " "
                     End If
                 End If
 
@@ -306,8 +307,8 @@ Public Class NWOrdersWSProject
                 i = i + 1
                 ' Extended = quantity × price × (1 − discount), where the discount is a fraction.
                 ' For example, 10 × 14.00 × (1 − 0.15) = 119.00, shown as "$119.00".
-                strReturnMessage = strReturnMessage & "Node " & i.ToString & ": Extended: " & Format((intQty * dblPrice * (1 - dblDiscount)), "$#,##0.00") & vbCrLf
-                dblTotal = dblTotal + (intQty * dblPrice * (1 - dblDiscount))
+                strReturnMessage = strReturnMessage & "Node " & i.ToString & ": Extended: " & Format((dblQty * dblPrice * (1 - dblDiscount)), "$#,##0.00") & vbCrLf
+                dblTotal = dblTotal + (dblQty * dblPrice * (1 - dblDiscount))
 
             Next
 
@@ -530,7 +531,7 @@ Public Class NWOrdersWSProject
     Public Sub OrderDetail_OrderID_OnAfterChange(ByVal e As DataDOMEvent)
 
         Dim strOrderID As String
-        Dim nodelistParent As IXMLDOMNode
+        Dim nodeOrderID As IXMLDOMNode
 
         If e.IsUndoRedo Or e.Operation = "Delete" Then
         Else
@@ -543,9 +544,9 @@ Public Class NWOrdersWSProject
 
             ' A detail row with a blank OrderID is given the remembered order ID.
             If strOrderID = "" And strThisOrderID <> "" Then
-                nodelistParent = e.Source.parentNode.parentNode.selectSingleNode("s0:OrderID")
-                If Not nodelistParent Is Nothing Then
-                    nodelistParent.text = strThisOrderID
+                nodeOrderID = e.Source.parentNode.parentNode.selectSingleNode("s0:OrderID")
+                If Not nodeOrderID Is Nothing Then
+                    nodeOrderID.text = strThisOrderID
                 End If
             End If
 
