@@ -20,11 +20,11 @@ Public Class AdamPrincipal
 
     Shared Sub New()
         ' Authorization Store Version
-        Dim adamRootString As Object = Configuration.ConfigurationSettings.AppSettings("AuthZStorePath")
-        If adamRootString Is Nothing Then Throw New System.Exception("Can't find AuthZStorePath in the config file")
+        Dim authZStorePath As Object = Configuration.ConfigurationSettings.AppSettings("AuthZStorePath")
+        If authZStorePath Is Nothing Then Throw New System.Exception("Can't find AuthZStorePath in the config file")
 
         Dim authZStore As New Microsoft.Interop.Security.AzRoles.AzAuthorizationStoreClass
-        authZStore.Initialize(0, adamRootString.ToString, Nothing)
+        authZStore.Initialize(0, authZStorePath.ToString, Nothing)
         m_store = authZStore
 
         'this is working on ADAM AZMAN Store
@@ -69,8 +69,7 @@ Public Class AdamPrincipal
     Private Shared Function pf_makeFullDN(ByVal p_Name As Object) As String
         Dim FullAdamUserStructure As Object = Configuration.ConfigurationSettings.AppSettings("FullAdamUserStructure")
         If FullAdamUserStructure Is Nothing Then Throw New System.Exception("Can't find FullAdamUserStructure in the config file")
-        Dim ADAMPathStructure As String = FullAdamUserStructure.ToString
-        Return String.Format(ADAMPathStructure, p_Name)
+        Return String.Format(FullAdamUserStructure.ToString, p_Name)
     End Function
 
     Private Shared Function pf_escapeLdapFilter(ByVal p_value As String) As String
