@@ -81,11 +81,11 @@ Public Class AddUser
 
         searcher.Filter = "(objectClass=user)"
 
-        Dim results As SearchResult
+        Dim result As SearchResult
         Me.ListBox1.Items.Clear()
         Dim found As SearchResultCollection = searcher.FindAll
-        For Each results In found
-            Dim rawSID As Byte() = results.Properties("objectSID").Item(0)
+        For Each result In found
+            Dim rawSID As Byte() = result.Properties("objectSID").Item(0)
             Dim ptr As IntPtr = AllocHGlobal(rawSID.Length)
             Copy(rawSID, 0, ptr, rawSID.Length)
             Dim sid As String
@@ -93,11 +93,11 @@ Public Class AddUser
             FreeHGlobal(ptr)
             Dim ls_user = New userinfo
             ls_user.SID = sid
-            ls_user.name = CType(results.Properties("name").Item(0), String)
-            ls_user.distinguishedname = CType(results.Properties("distinguishedname").Item(0), String)
+            ls_user.name = CType(result.Properties("name").Item(0), String)
+            ls_user.distinguishedname = CType(result.Properties("distinguishedname").Item(0), String)
             Me.ListBox1.Items.Add(ls_user)
 
-            Me.m_SIDNAMEHashtable.Add(sid, results.Properties("name").Item(0))
+            Me.m_SIDNAMEHashtable.Add(sid, result.Properties("name").Item(0))
         Next
         ' The results, the searcher and the entry's connection are released once the users are listed.
         found.Dispose()
@@ -208,9 +208,7 @@ Public Class AddUser
             Return
         End If
 
-        Dim mymember As Object = Me.ListBox2.SelectedItems.Item(0)
-
-        Dim l_HelperUser As HelperUser = CType(mymember, HelperUser)
+        Dim l_HelperUser As HelperUser = CType(Me.ListBox2.SelectedItems.Item(0), HelperUser)
         Dim l_Role As Microsoft.Interop.Security.AzRoles.IAzRole = l_HelperUser.mParentIAzRole
 
         l_Role.DeleteMember(l_HelperUser.SID)

@@ -55,8 +55,7 @@ Public Class testbind
             ' Creating the entry does not connect. The bind happens here, so connection and login
             ' errors surface at this call and reach the Catch.
             myrslt = mysearcher.FindAll()
-            Dim x As Integer = myrslt.Count
-            MessageBox.Show(x.ToString())
+            MessageBox.Show(myrslt.Count.ToString())
             MessageBox.Show(myentry.AuthenticationType.ToString())
         Catch ex As Exception
             MessageBox.Show(ex.Message)
