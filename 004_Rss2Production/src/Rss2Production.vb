@@ -51,7 +51,7 @@ Public Class Rss2Production
 
                 strWho = (System.Environment.UserDomainName + "\" + System.Environment.UserName)
 
-                With ThisApplication
+                With thisApplication
                     If .MachineOnlineState = XdMachineOnlineState.xdOnline Then
                         blnOnLine = True
                         strMessage = strMessage + System.Environment.MachineName + " is on line." + vbCrLf
@@ -70,7 +70,7 @@ Public Class Rss2Production
                     Dim strIs As String = strWho + " is "
                     Dim strAMemberOf As String = "a member of "
                     Dim strNot As String = "not "
-                    With ThisApplication.User
+                    With thisApplication.User
                         strMessage = strMessage + strIs
                         If Not .IsCurrentUser("MIRALIX\Administrator") Then
                             strMessage = strMessage + strNot
@@ -98,8 +98,8 @@ Public Class Rss2Production
                         strMessage = strMessage + strAMemberOf + "IPUsersDist (Distribution Group)." + vbCrLf
                     End With
 
-                    strMessage = strMessage + "Current InfoPath 2003 version is: " + ThisApplication.Version
-                    ThisXDocument.UI.Alert(strMessage)
+                    strMessage = strMessage + "Current InfoPath 2003 version is: " + thisApplication.Version
+                    thisXDocument.UI.Alert(strMessage)
                 End With
             End If
 
