@@ -114,14 +114,14 @@ Namespace System.DirectoryServices
                 conn.SecureSocketLayer = (m_authenticationType And AuthenticationTypes.SecureSocketsLayer) <> 0
                 If colon < 0 Then
                     ' With no port named, SSL goes to LDAP's SSL port and the rest to its plain one.
-                    conn.Connect(m_server, If(conn.SecureSocketLayer, 636, 389))
+                    conn.Connect(m_server, If(conn.SecureSocketLayer, LdapConnection.DEFAULT_SSL_PORT, LdapConnection.DEFAULT_PORT))
                 Else
                     conn.Connect(m_server.Substring(0, colon), Integer.Parse(m_server.Substring(colon + 1)))
                 End If
                 GC.SuppressFinalize(GetType(LdapConnection).GetField("conn", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(conn))
                 Try
                     If Not String.IsNullOrEmpty(m_user) And (m_authenticationType And AuthenticationTypes.Anonymous) = 0 Then
-                        conn.Bind(3, m_user, m_password)
+                        conn.Bind(LdapConnection.Ldap_V3, m_user, m_password)
                     End If
                 Catch
                     ' A refused bind leaves no connection open, as in the real one.
