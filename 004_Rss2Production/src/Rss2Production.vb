@@ -137,8 +137,7 @@ Public Class Rss2Production
             End If
 
             ' Build the file name from the current date and time
-            Dim oLastWrite As Date = Now()
-            Dim strDateTime As String = oLastWrite.ToString("s")
+            Dim strDateTime As String = Now().ToString("s")
             ' Worked format: "s" gives yyyy-MM-ddTHH:mm:ss. Cutting at the last colon drops
             ' the seconds, and removing colons and dashes leaves "Rss" + yyyyMMddTHHmm +
             ' ".xml". Two forms opened within the same minute therefore get the same name.
@@ -435,15 +434,15 @@ Public Class Rss2Production
         ' Validating against a schema: http://msdn2.microsoft.com/en-us/library/7w1t51fe.aspx
         ' Source XSD from http://education.indiana.edu/~cte/rss/
 
-        Dim strFile1 As String = strRssPath + "\rss-2_0.xsd"
-        If File.Exists(strFile1) Then
+        Dim strSchemaFile As String = strRssPath + "\rss-2_0.xsd"
+        If File.Exists(strSchemaFile) Then
             ' strErrors is cleared only on this branch; the other branch replaces it with the
             ' missing-schema message.
             strErrors = ""
             Dim sc As New Schema.XmlSchemaCollection()
             ' An empty namespace registers the schema for unqualified elements, matching the
             ' rss elements once the XHTML namespace is stripped.
-            sc.Add("", strFile1)
+            sc.Add("", strSchemaFile)
             ' Validate the document
             Dim str As New StringReader(strDoc)
             Dim tr As New XmlTextReader(str)
@@ -462,7 +461,7 @@ Public Class Rss2Production
                 .Close()
             End With
         Else
-            strErrors = "The schema file ('" + strFile1 + "') is missing. Can't validate the document."
+            strErrors = "The schema file ('" + strSchemaFile + "') is missing. Can't validate the document."
         End If
 
     End Sub
